@@ -51,6 +51,11 @@ Partial Public Class EMR_TreatmentBoard
         GenFunc.CheckSession()
         If Not IsPostBack Then
             hdnMoreDetails.Value = Request("MoreDetails")
+            Dim objAllergiesBLL As New AllergiesBLL
+            rptDrugAllergyHistory.DataSource = objAllergiesBLL.RetrieveAsDt(Request("pt_no"), 50, "D")
+            rptDrugAllergyHistory.DataBind()
+            rptOtherAllergyHistory.DataSource = objAllergiesBLL.RetrieveAsDt(Request("pt_no"), 50, "X")
+            rptOtherAllergyHistory.DataBind()
         End If
         Try
 

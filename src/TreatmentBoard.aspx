@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="TreatmentBoard.aspx.vb" Inherits="EMR_TreatmentBoard" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="TreatmentBoard.aspx.vb" Inherits="EMR_TreatmentBoard" %>
 <%@ Import Namespace="System.Data.OracleClient" %>
 <%@ Import Namespace="System.Double" %>
 

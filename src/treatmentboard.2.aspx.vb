@@ -1,5 +1,5 @@
 Imports System.Web.UI
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 
 Partial Class EMR_TreatmentBoard
     Inherits System.Web.UI.Page

@@ -1,5 +1,5 @@
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Net
 Imports System.IO
 Imports System.Web.UI.WebControls
@@ -35,7 +35,7 @@ Partial Class EMR_TreatmentBoard
                 Reportid = DocCode
             End If
             Dim sbPhysioNotesList As New System.Text.StringBuilder
-            Dim objphysioTherapylst As New Cylaza.Sysatro.CAS.Domain.PhysiotherapyBLL
+            Dim objphysioTherapylst As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
             dtPhysioNotes.Clear()
             dtPhysioNotes.Reset()
             dtPhysioNotes = objphysioTherapylst.PhysiotherapyResultView(PtNo, "", "", "", "Y")
@@ -130,7 +130,7 @@ Partial Class EMR_TreatmentBoard
             If mydata = "Y" Then
                 Reportid = DocCode
             End If
-            Dim objorderlst As New Cylaza.Sysatro.CAS.Domain.TreatmentBoardBLL
+            Dim objorderlst As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dtOrderHistory As New DataTable
             OrderStatusCount = 0
             Dim objSettingDto As New DoctorSettingsDto
