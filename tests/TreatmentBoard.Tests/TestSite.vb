@@ -45,7 +45,7 @@ Public Module TestSite
     ''' sets a key, "Key" alone leaves it out, and "Session=doctor" signs that doctor in first.
     ''' </summary>
     Public Function Panel(method As String, ptNo As String, ParamArray keys() As String) As String
-        Dim paramData As New Dictionary(Of String, String) From {{"PtNo", ptNo}, {"VisitNo", ""}, {"DoCode", "TD1"}, {"MultiVitals", "N"}, {"Mydata", "N"}, {"ExpandMode", "N"}, {"RowCount", "0"}}
+        Dim paramData As New Dictionary(Of String, String) From {{"PtNo", ptNo}, {"VisitNo", ""}, {"DoCode", "TD1"}, {"MultiVitals", "N"}, {"Mydata", "N"}, {"ExpandMode", "N"}, {"RowCount", "0"}, {"DistinctData", "N"}}
         Dim client As HttpClient = NewClient()
         For Each key As String In keys
             Dim parts() As String = key.Split("="c, 2)
