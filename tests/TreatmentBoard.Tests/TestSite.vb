@@ -36,6 +36,12 @@ Public Module TestSite
         End Using
     End Function
 
+    ''' <summary>Seeds a visit (consulted half an hour later) and answers its key.</summary>
+    Public Function Visit(pt As String, doctor As String, time As String, Optional opip As String = "OP", Optional diagnosis As String = Nothing, Optional advice As String = Nothing) As Integer
+        Return CInt(Seed("INSERT INTO visits (pt_no, visitno, do_code, opip, visittime, consulttime, opc_diagn, otheradv) VALUES (@p0, 'V1', @p1, @p2, @p3::timestamp, @p3::timestamp + interval '30 minutes', @p4, @p5) RETURNING opn_key",
+                         pt, doctor, opip, time, If(diagnosis, CObj(DBNull.Value)), If(advice, CObj(DBNull.Value))))
+    End Function
+
     Public Function NewClient() As HttpClient
         Return New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = New CookieContainer}) With {.BaseAddress = New Uri("http://127.0.0.1:8080")}
     End Function

@@ -4,11 +4,6 @@ Imports Xunit
 ''' <summary>Jobs 2-8 and 22: visits, diagnoses, vitals, prescriptions, allergies, orders, visit period, order status.</summary>
 Public Class VisitPanelsTests
 
-    Private Shared Function Visit(pt As String, doctor As String, time As String, Optional opip As String = "OP", Optional diagnosis As String = Nothing, Optional advice As String = Nothing) As Integer
-        Return CInt(Seed("INSERT INTO visits (pt_no, visitno, do_code, opip, visittime, consulttime, opc_diagn, otheradv) VALUES (@p0, 'V1', @p1, @p2, @p3::timestamp, @p3::timestamp + interval '30 minutes', @p4, @p5) RETURNING opn_key",
-                         pt, doctor, opip, time, If(diagnosis, CObj(DBNull.Value)), If(advice, CObj(DBNull.Value))))
-    End Function
-
     <Fact>
     Public Sub LoadVisitShowsVisitsAndAdmissionsNewestFirst()
         Dim pt = NewPatient()

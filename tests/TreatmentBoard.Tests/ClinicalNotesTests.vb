@@ -1,0 +1,87 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Jobs 9-18: complaints, history, review of systems, examinations, past and social history, reports, other examinations, clinical problem.</summary>
+Public Class ClinicalNotesTests
+
+    Private Const Entries As String = "INSERT INTO comp_exams (opn_key, compexamtype, edc_repkey, orderslno, description, remarks, period, periodtype, useyes) VALUES "
+
+    <Fact>
+    Public Sub LoadComplaintsDatesEachVisitOnceWithPeriodAndRemarks()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 1, NULL, 1, 'FEVER', 'high grade', 3, 1, '0'), (@p0, 10, NULL, 2, 'COUGH', '', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Seed(Entries & "(@p0, 1, NULL, 1, 'KNEE PAIN', NULL, 2, 2, '0')", Visit(pt, "TD2", "2026-02-03 10:00"))
+        Dim html = Panel("LoadComplaints", pt)
+        Assert.Matches("(?s)^<div id='divComplaint'.*>03/02/2026</b>.*<b>KNEE PAIN \(2 Weeks\)</b>\s*</div>.*>02/01/2026</b>.*<b>FEVER \(3 Days\)</b>\s* : high grade</div>" &
+                       ".*<td  style='width:15%;font-weight:bold;'></td>\s*<td style='width:85%;'>\s*<div class='divArticle'><b>COUGH </b>", html)
+        Assert.Equal(2, Regex.Matches(html, "class='subColortd'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub LoadComplaintsKeepsTheSignedInDoctorsDepartment()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 1, NULL, 1, 'FEVER', NULL, 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Seed(Entries & "(@p0, 1, NULL, 1, 'KNEE PAIN', NULL, 0, 0, '0')", Visit(pt, "TD2", "2026-02-03 10:00"))
+        Dim mine = Panel("LoadComplaints", pt, "Mydata=Y", "Session=TD2")
+        Assert.Contains("KNEE PAIN", mine)
+        Assert.DoesNotContain("FEVER", mine)
+        Assert.Equal("", Panel("LoadComplaints", pt, "Mydata=Y", "Session=TD3"))
+    End Sub
+
+    <Fact>
+    Public Sub EachExaminationPanelHoldsOnlyItsOwnType()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 2, NULL, 1, 'HISTORY TWO', 'since May', 0, 0, '0'), (@p0, 5, NULL, 1, 'REVIEW FIVE', NULL, 0, 0, '0')," &
+             " (@p0, 6, NULL, 1, 'EXAM SIX', NULL, 0, 0, '0'), (@p0, 8, NULL, 1, 'REPORT EIGHT', 'normal', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Dim panels = {({"HistoryofComplaints", "divComplaintHist", "HISTORY TWO"}), ({"ReviewofSymptoms", "divReview", "REVIEW FIVE"}),
+                      ({"PhysicalExam", "divPhysicalExam", "EXAM SIX"}), ({"ReportsAndnotes", "divReports", "REPORT EIGHT"})}
+        For Each expected In panels
+            Dim html = Panel(expected(0), pt)
+            Assert.StartsWith("<div id='" & expected(1) & "'", html)
+            For Each other In panels
+                If other Is expected Then Assert.Contains(other(2), html) Else Assert.DoesNotContain(other(2), html)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PastHistoryShowsThePeriodOnlyAboveZero()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 3, NULL, 1, 'ASTHMA', 'on inhaler', 5, 4, '0'), (@p0, 3, NULL, 2, 'DIABETES', NULL, 0, 0, '0'), (@p0, 4, NULL, 1, 'APPENDECTOMY', 'done', 0, 0, '0')",
+             Visit(pt, "TD1", "2026-01-02 09:00"))
+        Dim medical = Panel("PastMedicalHistory", pt)
+        Assert.Matches("(?s)^<div id='divPastMedical'.*ASTHMA \(5 Years\)</span>\s*<div class='divArticle'>on inhaler</div>.*DIABETES </span>", medical)
+        Assert.DoesNotContain("APPENDECTOMY", medical)
+        Assert.Matches("(?s)^<div id='divSurgicalHist'.*APPENDECTOMY </span>\s*<div class='divArticle'>done</div>", Panel("PasSurgicalHistory", pt))
+    End Sub
+
+    <Fact>
+    Public Sub SocialHistoryAnswersYesOrNo()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 7, NULL, 1, 'SMOKING', NULL, 10, 4, '1'), (@p0, 7, NULL, 2, 'ALCOHOL', NULL, 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Dim html = Panel("SocialHistory", pt)
+        Assert.Matches("(?s)^<div id='divSocialHist'.*SMOKING : Yes \(10 Years\)</span>.*ALCOHOL : No </span>", html)
+    End Sub
+
+    <Fact>
+    Public Sub LoadOtherExamGivesOnePanelPerHeadingAndLeavesOutEmptyEntries()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 11, 'Eye exam', 1, 'VISION', '6/6', 0, 0, '0'), (@p0, 11, 'Eye exam', 2, 'COLOUR', NULL, 0, 0, '0')," &
+             " (@p0, 11, 'Ear exam', 3, 'HEARING', NULL, 2, 1, '0'), (@p0, 12, 'Eye exam', 4, 'PRESSURE', 'high', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Dim html = Panel("LoadOtherExam", pt, "edntype=11")
+        Assert.Equal(2, Regex.Matches(html, "<div id='divOtherExam'[^>]*data-edntype='11'").Count)
+        Assert.Matches("(?s)<h4>EAR EXAM<.*>02/01/2026</b>.*<b>HEARING \(2 Days\)</b>.*<h4>EYE EXAM<.*>02/01/2026</b>.*<b>VISION </b>\s* : 6/6</div>", html)
+        Assert.DoesNotContain("COLOUR", html)
+        Assert.DoesNotContain("PRESSURE", html)
+    End Sub
+
+    <Fact>
+    Public Sub ClinicalProblemsShowsTheNewestTextEncoded()
+        Dim pt = NewPatient()
+        Seed("INSERT INTO clinical_problems (pt_no, cpc_clproblem, entered) VALUES (@p0, 'OLD PROBLEM', '2026-01-01'), (@p0, E'pain <severe>\nsince monday', '2026-02-01')", pt)
+        Dim html = Panel("ClinicalProblems", pt)
+        Assert.Contains("<div class='divArticle'>pain &lt;severe&gt;<br />since monday</div>", html)
+        Assert.DoesNotContain("OLD PROBLEM", html)
+    End Sub
+
+End Class
