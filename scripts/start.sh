@@ -27,10 +27,11 @@ rm -rf "$SITE" && mkdir -p "$SITE/EMR" "$SITE/bin"
 cp src/TreatmentBoard.aspx "$SITE/EMR/" && cp src/web.config stubs/Login.aspx "$SITE/" && cp "$RUN"/build/*.dll "$SITE/bin/"
 
 # fastcgi-mono-server4 finds the vbnc stand-in first on its PATH.
-PATH="$ROOT/stubs:$PATH" MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$SITE/" /socket=tcp:127.0.0.1:9000 \
+PATH="$ROOT/stubs:$PATH" nohup fastcgi-mono-server4 /applications=/:"$SITE/" /socket=tcp:127.0.0.1:9000 \
   >"$RUN/fastcgi.log" 2>&1 &
 echo $! >"$RUN/fastcgi.pid"
 cat >"$RUN/nginx.conf" <<CONF
+user root;
 pid $RUN/nginx.pid;
 error_log $RUN/nginx-error.log;
 events {}
