@@ -9,7 +9,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetMasterData(ByVal reqNo As String, ByVal ptNo As String, ByVal strFrom As String, ByVal strTo As String, ByVal strStatus As String) As DataTable
             Return Query("SELECT r.*, d.doc_name AS doctorname, i.surgerycode, i.surgeryname, i.cnt," &
                          " (SELECT count(*) FROM theatre_bookings b WHERE b.reqno = r.reqno) AS bookcnt FROM surgery_requests r LEFT JOIN doctors d ON d.do_code = r.doctorcode" &
-                         " CROSS JOIN LATERAL (SELECT min(surgerycode) AS surgerycode, (array_agg(surgeryname ORDER BY id))[1] AS surgeryname, count(*) AS cnt" &
+                         " CROSS JOIN LATERAL (SELECT (array_agg(surgerycode ORDER BY id))[1] AS surgerycode, (array_agg(surgeryname ORDER BY id))[1] AS surgeryname, count(*) AS cnt" &
                          " FROM surgery_request_items WHERE reqno = r.reqno) i WHERE r.pt_no = @p0", ptNo)
         End Function
 
