@@ -376,8 +376,8 @@ Partial Public Class EMR_TreatmentBoard
             If strMydata = "Y" Then
                 strMultiSel = strDoCode
             End If
-            hosDto = New HospitalSettingsDto
             objSettings = New SettingsBLL
+            hosDto = objSettings.GetHospitalSettings()
 
             opConsult = New OpConsultBLL
             dtitem = New DataTable

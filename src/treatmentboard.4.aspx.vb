@@ -47,8 +47,8 @@ Partial Class EMR_TreatmentBoard
                 Doctor_Name As String = ""
             If Mydata = "Y" Then Doctor = DoCode
 
-            Dim _HospitalSettings = New HospitalSettingsDto()
             Dim brModuleModule As SettingsBLL = New SettingsBLL
+            Dim _HospitalSettings = brModuleModule.GetHospitalSettings()
             Dim opCodeBll As OpConsultBLL = New OpConsultBLL
 
             Dim dt As DataTable = New DataTable
@@ -127,7 +127,6 @@ Partial Class EMR_TreatmentBoard
                     sb.AppendLine("</table>")
                     sb.AppendLine("</div>")
 
-                    ' The setting is read from a freshly constructed HospitalSettingsDto.
                     If _HospitalSettings.ShowUserLog Then
                         ' The wrapper div is opened and closed under the same condition, so the
                         ' markup stays balanced when both names are empty.

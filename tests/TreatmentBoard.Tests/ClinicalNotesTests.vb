@@ -45,6 +45,36 @@ Public Class ClinicalNotesTests
     End Sub
 
     <Fact>
+    Public Sub RowCountCapsEachTypeOnItsOwn()
+        Dim pt = NewPatient()
+        Seed(Entries & "(@p0, 5, NULL, 1, 'REVIEW ONE', NULL, 0, 0, '0'), (@p0, 5, NULL, 2, 'REVIEW TWO', NULL, 0, 0, '0'), (@p0, 5, NULL, 3, 'REVIEW THREE', NULL, 0, 0, '0')," &
+             " (@p0, 6, NULL, 1, 'EXAM ONE', NULL, 0, 0, '0'), (@p0, 6, NULL, 2, 'EXAM TWO', NULL, 0, 0, '0'), (@p0, 8, NULL, 3, 'REPORT', NULL, 0, 0, '0')," &
+             " (@p0, 1, NULL, 4, 'FEVER', NULL, 0, 0, '0'), (@p0, 9, 'Skin exam', 5, 'RASH', 'dry', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        Assert.Contains("FEVER", Panel("LoadComplaints", pt, "RowCount=3"))
+        Assert.Contains("RASH", Panel("LoadOtherExam", pt, "RowCount=3", "edntype=9"))
+        Dim review = Panel("ReviewofSymptoms", pt, "RowCount=2")
+        Assert.Contains("REVIEW TWO", review)
+        Assert.DoesNotContain("REVIEW THREE", review)
+    End Sub
+
+    <Fact>
+    Public Sub ExaminationPanelsShowTheUserLogOnlyWhenTheHospitalSetsIt()
+        Dim pt = NewPatient()
+        Seed("INSERT INTO comp_exams (opn_key, compexamtype, description, username) VALUES (@p0, 5, 'REVIEW', 'MARY JONES'), (@p0, 6, 'EXAM', 'MARY JONES')", Visit(pt, "TD1", "2026-01-02 09:00"))
+        For Each method In {"ReviewofSymptoms", "PhysicalExam"}
+            Assert.DoesNotContain("Entered by", Panel(method, pt))
+        Next
+        Seed("UPDATE hospital_settings SET showuserlog = true")
+        Try
+            For Each method In {"ReviewofSymptoms", "PhysicalExam"}
+                Assert.Matches("(?s) For John Smith\s*<br />\s* Entered by :Mary Jones\s*</div>\s*</div>\s*$", Panel(method, pt))
+            Next
+        Finally
+            Seed("UPDATE hospital_settings SET showuserlog = false")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PastHistoryShowsThePeriodOnlyAboveZero()
         Dim pt = NewPatient()
         Seed(Entries & "(@p0, 3, NULL, 1, 'ASTHMA', 'on inhaler', 5, 4, '0'), (@p0, 3, NULL, 2, 'DIABETES', NULL, 0, 0, '0'), (@p0, 4, NULL, 1, 'APPENDECTOMY', 'done', 0, 0, '0')",
