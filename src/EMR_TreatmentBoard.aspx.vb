@@ -140,7 +140,7 @@ Partial Class EMR_TreatmentBoard
                             End If
                             cnt = cnt + 1
                             If (Not IsDBNull(dr("SBP")) AndAlso Val(dr("SBP")) > 0 AndAlso Val(dr("SBP_PANIC_MIN")) > 0 AndAlso Val(dr("SBP_PANIC_MAX")) > 0) Or (Not IsDBNull(dr("DBP")) AndAlso Val(dr("DBP")) > 0 AndAlso Val(dr("DBP_PANIC_MIN")) > 0 AndAlso Val(dr("DBP_PANIC_MAX")) > 0) Then
-                                If Val(dr("SBP")) < Val(dr("SBP_PANIC_MIN")) Or Val(dr("SBP")) > Val(dr("SBP_PANIC_MAX")) Or (Val(dr("DBP")) < Val(dr("DBP_PANIC_MIN")) Or Val(dr("DBP")) > Val(dr("DBP_PANIC_MAX"))) Then
+                                If (Val(dr("SBP_PANIC_MIN")) > 0 AndAlso Val(dr("SBP_PANIC_MAX")) > 0 AndAlso (Val(dr("SBP")) < Val(dr("SBP_PANIC_MIN")) Or Val(dr("SBP")) > Val(dr("SBP_PANIC_MAX")))) Or (Not IsDBNull(dr("DBP")) AndAlso Val(dr("DBP")) > 0 AndAlso Val(dr("DBP_PANIC_MIN")) > 0 AndAlso Val(dr("DBP_PANIC_MAX")) > 0 AndAlso (Val(dr("DBP")) < Val(dr("DBP_PANIC_MIN")) Or Val(dr("DBP")) > Val(dr("DBP_PANIC_MAX")))) Then
                                     strBuilder.AppendLine(If(Val(dr("SBP")) <> 0, "<td >" & gfn.GetDateString(dr("ENT_DATE"), "dd/MM/yyyy hh:mm:ss tt") & "<br />  " & "<b style='color:red;'> " & dr("SBP") & "/" & dr("DBP") & " mm Hg </b></td>", ""))
                                 Else
                                     strBuilder.AppendLine(If(Val(dr("SBP")) <> 0, "<td >" & gfn.GetDateString(dr("ENT_DATE"), "dd/MM/yyyy hh:mm:ss tt") & "<br />   " & "<b> " & dr("SBP") & "/" & dr("DBP") & " mm Hg </b></td>", ""))

@@ -112,7 +112,8 @@ Partial Public Class EMR_TreatmentBoard
                     countrow = countrow + 1
                     ' A change in VSC_SLNO starts a new visit group. Advice still pending from the
                     ' previous group is written out first. Clearing prevvisitdate makes the next
-                    ' check write a new group header.
+                    ' check write a new group header, and clearing consultDate keeps the previous
+                    ' group's consult time out of it.
                     If countrow > 1 And Slno_Row <> dr("VSC_SLNO").ToString Then
                         If advice_Data <> "" Then
                             sbcorse.AppendLine("<tr>")
@@ -127,10 +128,12 @@ Partial Public Class EMR_TreatmentBoard
                             sbcorse.AppendLine("</tr>")
                         End If
                         prevvisitdate = Nothing
+                        consultDate = Nothing
                         prevdocname = ""
                     End If
 
-                    ' When these columns are null, the values from the previous row are kept.
+                    ' When these columns are null, the values from the previous row are kept (the consult
+                    ' time only within its group).
                     If (IsDBNull(dr("VSD_DATE")) = False) Then
                         visitdate = dr("VSD_DATE")
                     End If
@@ -157,11 +160,11 @@ Partial Public Class EMR_TreatmentBoard
                         End If
                         sbcorse.AppendLine("<tr class='subColortd' style='text-align: left;'>")
                         sbcorse.AppendLine("<td colspan=6 style='text-align: left; font-weight: bold;'class='TableData'>")
-                        If Not IsNothing(visitdate) Then
+                        If visitdate <> Nothing Then
                             sbcorse.AppendLine("Visit Date :- " & MyGen.GetDateString(visittime, "dd/MM/yyyy hh:mm:ss tt"))
                         End If
 
-                        If Not IsNothing(consultDate) Then
+                        If consultDate <> Nothing Then
                             sbcorse.AppendLine("&nbsp &nbsp Consulted Time :- " & MyGen.GetDateString(consultDate, "hh:mm:ss tt"))
                         End If
                         sbcorse.AppendLine("&nbsp &nbsp Doctor :- " & HttpUtility.HtmlEncode(docname) & "</td>") 'Doc Name
@@ -195,6 +198,8 @@ Partial Public Class EMR_TreatmentBoard
 
                         If Not IsDBNull(dr("PeriodTypeDesc")) Then
                             sbcorse.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(dr("PeriodTypeDesc")) = True, "", dr("PeriodTypeDesc")))) & "</td>")
+                        Else
+                            sbcorse.AppendLine("<td class='TableData'></td>")
                         End If
 
                         sbcorse.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(dr("Remarks")) = True, "", dr("Remarks")))) & "</td>")

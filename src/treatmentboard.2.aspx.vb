@@ -159,7 +159,7 @@ Partial Class EMR_TreatmentBoard
                     If Not IsDBNull(dtallergy_NKA.Rows(0)("OTHERALLERGY")) AndAlso dtallergy_NKA.Rows(0)("OTHERALLERGY").ToString().ToUpper() = "NKA" Then
                         sbPatientAllergies.Append("<article>No Known Allergies")
                     Else
-                        sbPatientAllergies.Append(Web.HttpUtility.HtmlEncode(dtallergy_NKA.Rows(0)("OTHERALLERGY").ToString()))
+                        sbPatientAllergies.Append("<article>" & Web.HttpUtility.HtmlEncode(dtallergy_NKA.Rows(0)("OTHERALLERGY").ToString()))
                     End If
                 End If
             End If

@@ -68,8 +68,8 @@ Partial Class EMR_TreatmentBoard
 
                 If dtComp.Rows.Count > 0 Then
                     For Each dr As DataRow In dtComp.Rows
-                        sb.AppendLine("<div class='SubTextSummary'>" & dr("DESCRIPTION") & "</div>")
-                        sb.AppendLine("<div class='divArticle'>" & dr("REMARKS") & "</div>")
+                        sb.AppendLine("<div class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()) & "</div>")
+                        sb.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dr("REMARKS").ToString()) & "</div>")
 
                     Next
 

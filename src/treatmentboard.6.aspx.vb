@@ -101,11 +101,11 @@ Partial Class EMR_TreatmentBoard
                                 sbOthExam.AppendLine("<td style='width:85%;'>")
                             End If
                             sbOthExam.AppendLine("<div class='divArticle'>")
-                            sbOthExam.AppendLine("<b>" + row("DESCRIPTION").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + " " & IIf(Val(row("Period")) > 0, "(" & row("Period") & " " & objOPCons.GetPeriodType(row("PERIODTYPE")) & ")", "") & "</b>")
+                            sbOthExam.AppendLine("<b>" + HttpUtility.HtmlEncode(row("DESCRIPTION").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + " " & IIf(Val(row("Period")) > 0, "(" & row("Period") & " " & objOPCons.GetPeriodType(row("PERIODTYPE")) & ")", "") & "</b>")
                             If row("REMARKS").ToString.Trim.Length > 0 Then
                                 sbOthExam.Append(" : ")
                             End If
-                            sbOthExam.AppendLine(row("REMARKS").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + "</div>")
+                            sbOthExam.AppendLine(HttpUtility.HtmlEncode(row("REMARKS").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + "</div>")
 
                             sbOthExam.AppendLine("</td></tr>")
                             dblOpdNo = Val(row("Opn_key"))
@@ -250,33 +250,33 @@ Partial Class EMR_TreatmentBoard
                         sb.AppendLine("<tr>")
                         sb.AppendLine("<td>Surgery Name</td>")
                         sb.AppendLine("<td>:</td>")
-                        sb.AppendLine("<td >" & IIf(IsDBNull(dRow("OPRPROCEDURE")), "", dRow("OPRPROCEDURE").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "<div class='divMoreSurgery' data-row='" & intCount & "'>More..</div></td>")
+                        sb.AppendLine("<td >" & IIf(IsDBNull(dRow("OPRPROCEDURE")), "", HttpUtility.HtmlEncode(dRow("OPRPROCEDURE").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "<div class='divMoreSurgery' data-row='" & intCount & "'>More..</div></td>")
                         sb.AppendLine("</tr>")
 
                         sb.AppendLine("<tr class='clsMoreshow clsMoreshow" & intCount & "'>")
                         sb.AppendLine("<td>Description</td>")
                         sb.AppendLine("<td>:</td>")
-                        sb.AppendLine("<td >" & IIf(IsDBNull(dRow("DESC_PROC")), "", dRow("DESC_PROC").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
+                        sb.AppendLine("<td >" & IIf(IsDBNull(dRow("DESC_PROC")), "", HttpUtility.HtmlEncode(dRow("DESC_PROC").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                         sb.AppendLine("</tr>")
                         If Not IsDBNull(dRow("OPER_FINDINGS")) Then
                             sb.AppendLine("<tr class='clsMoreshow clsMoreshow" & intCount & "'>")
                             sb.AppendLine("<td>Operative findings</td>")
                             sb.AppendLine("<td>:</td>")
-                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("OPER_FINDINGS")), "", dRow("OPER_FINDINGS").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
+                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("OPER_FINDINGS")), "", HttpUtility.HtmlEncode(dRow("OPER_FINDINGS").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                             sb.AppendLine("</tr>")
                         End If
                         If Not IsDBNull(dRow("POSTOPER")) Then
                             sb.AppendLine("<tr  class='clsMoreshow clsMoreshow" & intCount & "'>")
                             sb.AppendLine("<td>Post Operative diagnosis</td>")
                             sb.AppendLine("<td>:</td>")
-                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("POSTOPER")), "", dRow("POSTOPER").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
+                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("POSTOPER")), "", HttpUtility.HtmlEncode(dRow("POSTOPER").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                             sb.AppendLine("</tr>")
                         End If
                         If Not IsDBNull(dRow("ONC_POSTOPINSTRUCTIONS")) Then
                             sb.AppendLine("<tr  class='clsMoreshow clsMoreshow" & intCount & "'>")
                             sb.AppendLine("<td>Post Operative instructions</td>")
                             sb.AppendLine("<td>:</td>")
-                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("ONC_POSTOPINSTRUCTIONS")), "", dRow("ONC_POSTOPINSTRUCTIONS").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
+                            sb.AppendLine("<td >" & IIf(IsDBNull(dRow("ONC_POSTOPINSTRUCTIONS")), "", HttpUtility.HtmlEncode(dRow("ONC_POSTOPINSTRUCTIONS").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                             sb.AppendLine("</tr>")
                         End If
 

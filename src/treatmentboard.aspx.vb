@@ -87,7 +87,7 @@ Partial Class EMR_TreatmentBoard
                     End If
                     sbVisit.AppendLine("<b>" + genFun.GetDateString(visitdr("VISITDATE"), "dd/MM/yyyy") + "</b></br><span style='display: inline-block; margin-left: 20px;'>" + genFun.GetDateString(visitdr("VISITTIME"), "hh:mm:ss tt  <br/> ddd").ToUpper() + "</span>")
                     sbVisit.AppendLine(" </div></td><td style='width:70%;'><div><b>Dr." & HttpUtility.HtmlEncode(visitdr("DOCNAME").ToString()) & "</b>")
-                    sbVisit.AppendLine(" <br/>" & HttpUtility.HtmlEncode(visitdr("SPECIALITY").ToString()) & "</td></tr>")
+                    sbVisit.AppendLine(" <br/>" & HttpUtility.HtmlEncode(visitdr("SPECIALITY").ToString()) & "</div>")
                     sbVisit.AppendLine("</td></tr>")
 
                 Next

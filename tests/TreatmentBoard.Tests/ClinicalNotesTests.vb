@@ -32,7 +32,7 @@ Public Class ClinicalNotesTests
     Public Sub EachExaminationPanelHoldsOnlyItsOwnType()
         Dim pt = NewPatient()
         Seed(Entries & "(@p0, 2, NULL, 1, 'HISTORY TWO', 'since May', 0, 0, '0'), (@p0, 5, NULL, 1, 'REVIEW FIVE', NULL, 0, 0, '0')," &
-             " (@p0, 6, NULL, 1, 'EXAM SIX', NULL, 0, 0, '0'), (@p0, 8, NULL, 1, 'REPORT EIGHT', 'normal', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
+             " (@p0, 6, NULL, 1, 'EXAM SIX', NULL, 0, 0, '0'), (@p0, 8, NULL, 1, 'REPORT EIGHT', 'Hb < 10 g/dl', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
         Dim panels = {({"HistoryofComplaints", "divComplaintHist", "HISTORY TWO"}), ({"ReviewofSymptoms", "divReview", "REVIEW FIVE"}),
                       ({"PhysicalExam", "divPhysicalExam", "EXAM SIX"}), ({"ReportsAndnotes", "divReports", "REPORT EIGHT"})}
         For Each expected In panels
@@ -42,6 +42,7 @@ Public Class ClinicalNotesTests
                 If other Is expected Then Assert.Contains(other(2), html) Else Assert.DoesNotContain(other(2), html)
             Next
         Next
+        Assert.Contains("<div class='divArticle'>Hb &lt; 10 g/dl</div>", Panel("ReportsAndnotes", pt))
     End Sub
 
     <Fact>
@@ -96,11 +97,11 @@ Public Class ClinicalNotesTests
     <Fact>
     Public Sub LoadOtherExamGivesOnePanelPerHeadingAndLeavesOutEmptyEntries()
         Dim pt = NewPatient()
-        Seed(Entries & "(@p0, 11, 'Eye exam', 1, 'VISION', '6/6', 0, 0, '0'), (@p0, 11, 'Eye exam', 2, 'COLOUR', NULL, 0, 0, '0')," &
+        Seed(Entries & "(@p0, 11, 'Eye exam', 1, 'VISION', '6/6 & clear', 0, 0, '0'), (@p0, 11, 'Eye exam', 2, 'COLOUR', NULL, 0, 0, '0')," &
              " (@p0, 11, 'Ear exam', 3, 'HEARING', NULL, 2, 1, '0'), (@p0, 12, 'Eye exam', 4, 'PRESSURE', 'high', 0, 0, '0')", Visit(pt, "TD1", "2026-01-02 09:00"))
         Dim html = Panel("LoadOtherExam", pt, "edntype=11")
         Assert.Equal(2, Regex.Matches(html, "<div id='divOtherExam'[^>]*data-edntype='11'").Count)
-        Assert.Matches("(?s)<h4>EAR EXAM<.*>02/01/2026</b>.*<b>HEARING \(2 Days\)</b>.*<h4>EYE EXAM<.*>02/01/2026</b>.*<b>VISION </b>\s* : 6/6</div>", html)
+        Assert.Matches("(?s)<h4>EAR EXAM<.*>02/01/2026</b>.*<b>HEARING \(2 Days\)</b>.*<h4>EYE EXAM<.*>02/01/2026</b>.*<b>VISION </b>\s* : 6/6 &amp; clear</div>", html)
         Assert.DoesNotContain("COLOUR", html)
         Assert.DoesNotContain("PRESSURE", html)
     End Sub

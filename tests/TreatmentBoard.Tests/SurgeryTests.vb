@@ -54,9 +54,9 @@ Public Class SurgeryTests
     Public Sub LoadOperationNotesShowsOneBlockPerNoteWithItsSpecialities()
         Dim pt = NewPatient()
         Note(pt, "OP", "2026-03-01 08:00", "Excision", "Dermatology")
-        Note(pt, "IP", "2026-04-02 08:00", "Appendectomy", "General Surgery", "Anaesthesia")
+        Note(pt, "IP", "2026-04-02 08:00", "Appendectomy & drain", "General Surgery", "Anaesthesia")
         Dim html = Panel("LoadOperationNotes", pt)
-        Assert.Matches("(?s)> 02/04/2026 <span[^>]*title='Admission'>IP</span>.*General Surgery, Anaesthesia.*Appendectomy<div.*laparoscopic" &
+        Assert.Matches("(?s)> 02/04/2026 <span[^>]*title='Admission'>IP</span>.*General Surgery, Anaesthesia.*Appendectomy &amp; drain<div.*laparoscopic" &
                        ".*> 01/03/2026 \s*</td>.*Dermatology.*Excision<div", html)
         Assert.Equal(2, Regex.Matches(html, ">Surgery Date<").Count)
     End Sub

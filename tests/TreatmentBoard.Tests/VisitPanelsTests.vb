@@ -57,16 +57,19 @@ Public Class VisitPanelsTests
     End Sub
 
     <Fact>
-    Public Sub LoadVitalTakesTheUnitFromSettingsAndKeepsTheDoctorsEntries()
+    Public Sub LoadVitalTakesTheUnitAndPanicRangesFromSettingsAndKeepsTheDoctorsEntries()
         Dim pt = NewPatient()
         Seed("INSERT INTO vitals (pt_no, do_code, ent_date, pulse) VALUES (@p0, 'TD1', '2026-03-05 10:00', 71), (@p0, 'TD2', '2026-03-06 10:00', 72)", pt)
         Seed("INSERT INTO vitals (pt_no, do_code, ent_date, temperature) VALUES (@p0, 'TD1', '2026-03-07 10:00', 37)", pt)
+        Seed("INSERT INTO vitals (pt_no, do_code, ent_date, sbp, dbp) VALUES (@p0, 'TD1', '2026-03-08 10:00', 120, 80)", pt)
         Assert.Contains("data-count='1'", Panel("LoadVital", pt, "Mydata=Y", "DoCode=TD2"))
-        Seed("UPDATE hospital_settings SET defaultunitoftemp = 'C'")
+        Seed("UPDATE hospital_settings SET defaultunitoftemp = 'C', sbp_panic_min = 0, sbp_panic_max = 0")
         Try
-            Assert.Contains("> O</label> C</b>", Panel("LoadVital", pt))
+            Dim html = Panel("LoadVital", pt)
+            Assert.Contains("> O</label> C</b>", html)
+            Assert.Contains("<b> 120/80 mm Hg </b>", html)
         Finally
-            Seed("UPDATE hospital_settings SET defaultunitoftemp = 'F'")
+            Seed("UPDATE hospital_settings SET defaultunitoftemp = 'F', sbp_panic_min = 90, sbp_panic_max = 160")
         End Try
     End Sub
 
@@ -76,12 +79,13 @@ Public Class VisitPanelsTests
         Dim older = Visit(pt, "TD1", "2026-01-02 09:00", advice:="drink water")
         Visit(pt, "TD2", "2026-02-03 10:00", advice:="rest")
         Seed("INSERT INTO prescriptions (opn_key, medicinename, externalmedicine, frequency, multifrequency, flagmultifreq, periodtypedesc, remarks, total_qty)" &
-             " VALUES (@p0, 'PARACETAMOL TABS', 'Y', '1-0-1', '1-1-1', 'Y', '5 Days', 'after food', 10), (@p0, 'AMOXICILLIN CAPS', 'N', '0-0-1', '1-1-1', 'N', '3 Days', '', 3)", older)
+             " VALUES (@p0, 'PARACETAMOL TABS', 'Y', '1-0-1', '1-1-1', 'Y', '5 Days', 'after food', 10), (@p0, 'AMOXICILLIN CAPS', 'N', '0-0-1', '1-1-1', 'N', NULL, 'at night', 3)", older)
+        Seed("UPDATE visits SET consulttime = NULL WHERE opn_key = @p0", older)
         Dim html = Panel("LoadPrescription", pt)
         Assert.Matches("(?s)Visit Date :- 03/02/2026 10:00:00 AM.*Consulted Time :- 10:30:00 AM.*Doctor :- ANNA LEE.*Other Advice.*rest" &
-                       ".*Visit Date :- 02/01/2026 09:00:00 AM.*Doctor :- JOHN SMITH" &
+                       ".*Visit Date :- 02/01/2026 09:00:00 AM\s*&nbsp &nbsp Doctor :- JOHN SMITH" &
                        ".*>1<span style='color:red;text-align:right;font-weight:bold;'> E </span></td>\s*<td class='TableData'>Paracetamol Tabs</td>\s*<td class='TableData'>1-1-1</td>" &
-                       ".*>2</td>\s*<td class='TableData'>Amoxicillin Caps</td>\s*<td class='TableData'>0-0-1</td>.*Other Advice.*drink water", html)
+                       ".*>2</td>\s*<td class='TableData'>Amoxicillin Caps</td>\s*<td class='TableData'>0-0-1</td>\s*<td class='TableData'></td>\s*<td class='TableData'>at night</td>.*Other Advice.*drink water", html)
     End Sub
 
     <Fact>
