@@ -26,7 +26,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtData As DataTable = New DataTable
             Dim sb As New System.Text.StringBuilder
             Dim GenFun As New GenFunction
-            Dim Doctor As String = ""
+            Dim strDoctorCode As String = ""
 
             ' Every key read below must be present in paramData. A missing key throws
             ' KeyNotFoundException, which the Catch turns into an empty result.
@@ -45,7 +45,7 @@ Partial Class EMR_TreatmentBoard
             Dim strRow As String = "",
                 Username As String = "",
                 Doctor_Name As String = ""
-            If Mydata = "Y" Then Doctor = DoCode
+            If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim brModuleModule As SettingsBLL = New SettingsBLL
             Dim _HospitalSettings = brModuleModule.GetHospitalSettings()
@@ -170,7 +170,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtData As DataTable = New DataTable
             Dim sb As New System.Text.StringBuilder
             Dim GenFun As New GenFunction
-            Dim Doctor As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim PtNo As String = paramData("PtNo")
             Dim VisitNo As String = paramData("VisitNo")
@@ -185,7 +185,7 @@ Partial Class EMR_TreatmentBoard
             Dim strRow As String = "",
                 Username As String = "",
                 Doctor_Name As String = ""
-            If Mydata = "Y" Then Doctor = DoCode
+            If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
             Dim brModuleModule As SettingsBLL = New SettingsBLL
@@ -268,7 +268,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtData As DataTable = New DataTable
             Dim sb As New System.Text.StringBuilder
             Dim GenFun As New GenFunction
-            Dim Doctor As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim PtNo As String = paramData("PtNo")
             Dim VisitNo As String = paramData("VisitNo")
@@ -283,7 +283,7 @@ Partial Class EMR_TreatmentBoard
             Dim strRow As String = "",
                 Username As String = "",
                 Doctor_Name As String = ""
-            If Mydata = "Y" Then Doctor = DoCode
+            If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
             Dim brModuleModule As SettingsBLL = New SettingsBLL
@@ -373,7 +373,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtData As DataTable = New DataTable
             Dim sb As New System.Text.StringBuilder
             Dim GenFun As New GenFunction
-            Dim Doctor As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim PtNo As String = paramData("PtNo")
             Dim VisitNo As String = paramData("VisitNo")
@@ -388,7 +388,7 @@ Partial Class EMR_TreatmentBoard
             Dim strRow As String = "",
                 Username As String = "",
                 Doctor_Name As String = ""
-            If Mydata = "Y" Then Doctor = DoCode
+            If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
             Dim brModuleModule As SettingsBLL = New SettingsBLL

@@ -165,7 +165,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtOpNotes As New DataTable
             Dim sbResult As New System.Text.StringBuilder
             Dim genFun As New GenFunction
-            Dim strDoCode As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim strPT_NO As String = paramData("PtNo")
             Dim strVISIT_NO As String = paramData("VisitNo")
@@ -181,7 +181,7 @@ Partial Class EMR_TreatmentBoard
             Dim strDate As String = ""
 
             If strMyData = "Y" Then
-                strDoCode = strDO_CODE
+                strDoctorCode = strDO_CODE
             End If
 
             Dim sb As New System.Text.StringBuilder

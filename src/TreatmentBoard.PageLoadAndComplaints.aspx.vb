@@ -70,7 +70,7 @@ Partial Public Class EMR_TreatmentBoard
     Public Shared Function LoadComplaints(paramData As Dictionary(Of String, String)) As String
 
         Dim strPtNo, strVisitNo, strDoCode, strDeptCode, strMultiVital, strMydata As String
-        Dim strMultiSel As String
+        Dim strDoctorCode As String
         Dim objBL As EMRItemBLL
         Dim dsitem As DataSet
         Dim dtitem, dtTop As DataTable
@@ -95,7 +95,7 @@ Partial Public Class EMR_TreatmentBoard
             dtitem = New DataTable
             htmlStr = New Text.StringBuilder
             objGen = New GenFunction
-            strMultiSel = ""
+            strDoctorCode = ""
             strPtNo = paramData("PtNo")
             strVisitNo = paramData("VisitNo")
             strDoCode = paramData("DoCode")
@@ -111,7 +111,7 @@ Partial Public Class EMR_TreatmentBoard
             strDoName = ""
             strUserName = ""
             If strMydata = "Y" Then
-                strMultiSel = strDoCode
+                strDoctorCode = strDoCode
             End If
             hosDto = New HospitalSettingsDto
             objSettings = New SettingsBLL
@@ -213,7 +213,7 @@ Partial Public Class EMR_TreatmentBoard
     Public Shared Function HistoryofComplaints(paramData As Dictionary(Of String, String)) As String
 
         Dim strPtNo, strVisitNo, strDoCode, strMultiVital, strMydata As String
-        Dim strMultiSel As String
+        Dim strDoctorCode As String
         Dim objBL As EMRItemBLL
         Dim dsitem As DataSet
         Dim dtitem, dtTop As DataTable
@@ -238,7 +238,7 @@ Partial Public Class EMR_TreatmentBoard
             dtitem = New DataTable
             htmlStr = New Text.StringBuilder
             objGen = New GenFunction
-            strMultiSel = ""
+            strDoctorCode = ""
             strPtNo = paramData("PtNo")
             strVisitNo = paramData("VisitNo")
             strDoCode = paramData("DoCode")
@@ -254,7 +254,7 @@ Partial Public Class EMR_TreatmentBoard
             strDoName = ""
             strUserName = ""
             If strMydata = "Y" Then
-                strMultiSel = strDoCode
+                strDoctorCode = strDoCode
             End If
             hosDto = New HospitalSettingsDto
             objSettings = New SettingsBLL
@@ -333,7 +333,7 @@ Partial Public Class EMR_TreatmentBoard
     Public Shared Function ReviewofSymptoms(paramData As Dictionary(Of String, String)) As String
 
         Dim strPtNo, strVisitNo, strDoCode, strMultiVital, strMydata As String
-        Dim strMultiSel As String
+        Dim strDoctorCode As String
         Dim objBL As EMRItemBLL
         Dim dsitem As DataSet
         Dim dtitem, dtTop As DataTable
@@ -358,7 +358,7 @@ Partial Public Class EMR_TreatmentBoard
             dtitem = New DataTable
             htmlStr = New Text.StringBuilder
             objGen = New GenFunction
-            strMultiSel = ""
+            strDoctorCode = ""
             strPtNo = paramData("PtNo")
             strVisitNo = paramData("VisitNo")
             strDoCode = paramData("DoCode")
@@ -374,7 +374,7 @@ Partial Public Class EMR_TreatmentBoard
             strDoName = ""
             strUserName = ""
             If strMydata = "Y" Then
-                strMultiSel = strDoCode
+                strDoctorCode = strDoCode
             End If
             objSettings = New SettingsBLL
             hosDto = objSettings.GetHospitalSettings()

@@ -19,7 +19,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtPhysioNotes As New DataTable
             Dim sbPhysioNotes As New Text.StringBuilder
             Dim objGenFun As New GenFunction()
-            Dim Reportid As String = ""
+            Dim strDoctorCode As String = ""
             Dim PtNo As String = paramData("PtNo")
             Dim VisitNo As String = paramData("VisitNo")
             Dim DocCode As String = paramData("DoCode")
@@ -32,7 +32,7 @@ Partial Class EMR_TreatmentBoard
             Dim edit As Boolean = False
             Dim groupName As String = ""
             If mydata = "Y" Then
-                Reportid = DocCode
+                strDoctorCode = DocCode
             End If
             Dim sbPhysioNotesList As New System.Text.StringBuilder
             Dim objphysioTherapylst As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
@@ -116,7 +116,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtOrderStatus As New DataTable
             Dim sbOrderStatusHistory As New Text.StringBuilder
             Dim objGenFun As New GenFunction()
-            Dim Reportid As String = ""
+            Dim strDoctorCode As String = ""
             Dim PtNo As String = paramData("PtNo")
             Dim VisitNo As String = paramData("VisitNo")
             Dim DocCode As String = paramData("DoCode")
@@ -128,7 +128,7 @@ Partial Class EMR_TreatmentBoard
             Dim routine As String = ""
             Dim edit As Boolean = False
             If mydata = "Y" Then
-                Reportid = DocCode
+                strDoctorCode = DocCode
             End If
             Dim objorderlst As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dtOrderHistory As New DataTable
@@ -136,7 +136,7 @@ Partial Class EMR_TreatmentBoard
             Dim objSettingDto As New DoctorSettingsDto
             Dim objSetting As New SettingsBLL
             objSettingDto = objSetting.GetDoctorSettings(DocCode)
-            dtOrderHistory = objorderlst.GetInvestigationRequestsHistory(Reportid, PtNo, "", "")
+            dtOrderHistory = objorderlst.GetInvestigationRequestsHistory(strDoctorCode, PtNo, "", "")
             If dtOrderHistory.Rows.Count > 0 Then
                 sbOrderStatusHistory.AppendLine("<div id='divsumOrdersStatus'><div id='divOrderStatus' class='TSDashBoard ThirtyPerW LGBorder W98  draggable' >")
                 sbOrderStatusHistory.AppendLine("<h4>INVESTIGATION ORDER STATUS <img src='../img/minimize16.png' class='DocMaximize FLR' data-value=""0""  title='Minimize View' /></h4>")

@@ -12,7 +12,7 @@ Partial Public Class EMR_TreatmentBoard
         Dim strMultiVitals As String
         Dim mydata As String
         Dim strExpandCollapse As String
-        Dim Existdocprev As String
+        Dim strDoctorCode As String
         Dim advice_Data As String
         Dim Slno_Row As String
         Dim consultDate As DateTime
@@ -34,7 +34,7 @@ Partial Public Class EMR_TreatmentBoard
             Dim sbcorse As New System.Text.StringBuilder
             MyGen = New GenFunction
             Dim countnotes As Integer
-            Existdocprev = ""
+            strDoctorCode = ""
             strPtNo = paramData("PtNo")
             strVisitNo = paramData("VisitNo")
             strDoCode = paramData("DoCode")
@@ -52,7 +52,7 @@ Partial Public Class EMR_TreatmentBoard
             ' Only when Mydata is "Y" is the doctor code passed through, so the result is limited
             ' to that doctor. Otherwise an empty code is passed.
             If mydata = "Y" Then
-                Existdocprev = strDoCode
+                strDoctorCode = strDoCode
             End If
             strIsCapital = "N"
             ' presccapital is optional. A missing key throws and is swallowed here, so
@@ -65,7 +65,7 @@ Partial Public Class EMR_TreatmentBoard
             newadvice = New DataTable
             Dim advicecount As Long = 0
 
-            newadvice = TreatmentBoard.GetPrescriptionDetails(strPtNo, Existdocprev, "")
+            newadvice = TreatmentBoard.GetPrescriptionDetails(strPtNo, strDoctorCode, "")
 
             Slno_Row = ""
             docname = ""

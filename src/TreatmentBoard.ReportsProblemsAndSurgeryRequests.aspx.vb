@@ -23,11 +23,11 @@ Partial Class EMR_TreatmentBoard
 
             Dim SFunc As New GenFunction()
 
-            Dim strDoc As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim strPtNo As String = paramData("PtNo")
             Dim strVisitOPIP As String = paramData("VisitNo")
-            Dim strDoc1 As String = paramData("DoCode")
+            Dim strDoCode As String = paramData("DoCode")
             Dim strVitalType As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
             Dim CmpExp As String = paramData("ExpandMode")
@@ -41,7 +41,7 @@ Partial Class EMR_TreatmentBoard
             Dim MyTotalWt As String = ""
 
             If (strMyData = "Y") Then
-                strDoc = strDoc1
+                strDoctorCode = strDoCode
             End If
 
             Dim objHosSettingDTO As New HospitalSettingsDto()
@@ -101,11 +101,11 @@ Partial Class EMR_TreatmentBoard
 
             Dim SFunc As New GenFunction()
 
-            Dim strDoc As String = ""
+            Dim strDoctorCode As String = ""
 
             Dim strPtNo As String = paramData("PtNo")
             Dim strVisitOPIP As String = paramData("VisitNo")
-            Dim strDoc1 As String = paramData("DoCode")
+            Dim strDoCode As String = paramData("DoCode")
             Dim strVitalType As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
             Dim CmpExp As String = paramData("ExpandMode")
@@ -119,7 +119,7 @@ Partial Class EMR_TreatmentBoard
             Dim MyTotalWt As String = ""
 
             If (strMyData = "Y") Then
-                strDoc = strDoc1
+                strDoctorCode = strDoCode
             End If
 
             Dim objHosSettingDTO As New HospitalSettingsDto()
@@ -165,12 +165,12 @@ Partial Class EMR_TreatmentBoard
             Dim dt As New DataTable
             Dim sb As New StringBuilder
             Dim SFunc As New GenFunction
-            Dim strDoc As String = ""
+            Dim strDoctorCode As String = ""
 
 
             Dim strPtNo As String = paramData("PtNo")
             Dim strVisitOPIP As String = paramData("VisitNo")
-            Dim strDoc1 As String = paramData("DoCode")
+            Dim strDoCode As String = paramData("DoCode")
             Dim strVitalType As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
             Dim CmpExp As String = paramData("ExpandMode")
@@ -182,7 +182,7 @@ Partial Class EMR_TreatmentBoard
             Dim AllegyQeryLoad As Boolean = False
             Dim btnAllergyDetailsLenReg As String = ""
             If (strMyData = "Y") Then
-                strDoc = strDoc1
+                strDoctorCode = strDoCode
             End If
 
             Dim SurgeryBLL As New TheaterBLL()

@@ -28,7 +28,7 @@ Partial Class EMR_TreatmentBoard
             Dim gfn As New GenFunction
             Dim hsDto As New HospitalSettingsDto
             Dim objSetBll As New SettingsBLL
-            Dim strHead As String = ""
+            Dim strDoctorCode As String = ""
             Dim RowCount As Integer
 
             ptNo = paramData.Item("PtNo")
@@ -44,13 +44,13 @@ Partial Class EMR_TreatmentBoard
             Dim flg As Boolean = False
 
             If Mydata = "Y" Then
-                strHead = doCode
+                strDoctorCode = doCode
             End If
 
             dt.Reset()
             cnt = 0
             hsDto = objSetBll.GetHospitalSettings()
-            dt = ti.RetrieveVitals(ptNo, strHead, "", "", "")
+            dt = ti.RetrieveVitals(ptNo, strDoctorCode, "", "", "")
 
             If dt.Rows.Count > 0 Then
                 Dim drw As DataRow = dt.[Select]("", "ENT_DATE desc").FirstOrDefault

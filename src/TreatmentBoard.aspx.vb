@@ -29,7 +29,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtVisits As New DataTable
             Dim sbVisit As New System.Text.StringBuilder
             Dim genFun As New GenFunction
-            Dim DoCodeMy As String = ""          '/Chks current login doctor filter
+            Dim strDoctorCode As String = ""          '/Chks current login doctor filter
             Dim strPtNo As String = paramData("PtNo")
             Dim strVIsitNo As String = paramData("VisitNo")
             Dim strDocode As String = paramData("DoCode")
@@ -41,7 +41,7 @@ Partial Class EMR_TreatmentBoard
             Dim strRowcount As Integer = paramData("RowCount")
             Dim strvisithistory As Boolean = False
             If strMydata = "Y" Then  '/Chks current login doctor filter
-                DoCodeMy = strDocode
+                strDoctorCode = strDocode
             End If
             Dim opHistoryDis As String = ""
             Dim settingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
@@ -114,7 +114,7 @@ Partial Class EMR_TreatmentBoard
             Dim dtDiag As New DataTable
             Dim sbDiag As New System.Text.StringBuilder
             Dim genFun As New GenFunction
-            Dim DoCodeMy As String = ""
+            Dim strDoctorCode As String = ""
             Dim strPtNo As String = paramData("PtNo")
             Dim strVIsitNo As String = paramData("VisitNo")
             Dim strDocode As String = paramData("DoCode")
