@@ -16,8 +16,8 @@ Partial Class EMR_TreatmentBoard
             Dim objGenFun As New GenFunction
             Dim strDoctorCode = ""
 
-            Dim DocCode = paramData("PtNo")
-            Dim strParentID = paramData("VisitNo")
+            Dim strPtNo = paramData("PtNo")
+            Dim strVisitNo = paramData("VisitNo")
             Dim strDoctorID = paramData("DoCode")
             Dim strMulvis = paramData("MultiVitals")
             Dim strMydata = paramData("Mydata")
@@ -37,10 +37,10 @@ Partial Class EMR_TreatmentBoard
             Dim intparentid As Integer
             Dim dtallergy_NKA As DataTable
             'Load Allergies 
-            objdt = objAllergiesBLL.RetrieveAsDt(DocCode, 50, "D") 'Added to rectify allergies repeating.
-            objDt_Allergy_Other = objAllergiesBLL.RetrieveAsDt(DocCode, 50, "X")
+            objdt = objAllergiesBLL.RetrieveAsDt(strPtNo, 50, "D") 'Added to rectify allergies repeating.
+            objDt_Allergy_Other = objAllergiesBLL.RetrieveAsDt(strPtNo, 50, "X")
             dtallergy_NKA = New DataTable()
-            dtallergy_NKA = objAllergiesBLL.RetrieveAsDt(DocCode, 50, "")
+            dtallergy_NKA = objAllergiesBLL.RetrieveAsDt(strPtNo, 50, "")
 
             If objdt.Rows.Count > 0 Or objDt_Allergy_Other.Rows.Count Or dtallergy_NKA.Rows.Count > 0 Then
                 If strExpandMode = "Y" Then
@@ -193,7 +193,7 @@ Partial Class EMR_TreatmentBoard
             Dim strDoctorCode As String = ""
 
             Dim strPtno = paramData("PtNo")
-            Dim strParentID = paramData("VisitNo")
+            Dim strVisitNo = paramData("VisitNo")
             Dim strDoctorID = paramData("DoCode")
             Dim strMulvis = paramData("MultiVitals")
             Dim strMydata = paramData("Mydata")

@@ -25,7 +25,7 @@ Partial Public Class EMR_TreatmentBoard
         Dim strIsCapital As String
         Dim countrow As Integer
         Try
-            Dim bolgpCount As Integer
+            Dim intRowCount As Integer
             Dim TreatmentBoard As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dadvice As New DataSet
             Dim newadvice_noMC As New DataTable
@@ -44,8 +44,8 @@ Partial Public Class EMR_TreatmentBoard
             ' RowCount is converted implicitly to Integer. A non-numeric value throws, and the
             ' outer Catch turns that into an empty result. The value caps the number of visit
             ' groups, and 0 means no cap.
-            bolgpCount = paramData("RowCount")
-            Dim counevents As Integer = 0
+            intRowCount = paramData("RowCount")
+            Dim intGroupCount As Integer = 0
             Dim generalinst As String = ""
 
             Dim existadvice As Boolean = False
@@ -75,7 +75,7 @@ Partial Public Class EMR_TreatmentBoard
             visittime = Nothing
             consultDate = Nothing
             prevdocname = ""
-            counevents = 0
+            intGroupCount = 0
             prevvisitdate = Nothing
 
             Dim inti As Integer = 1
@@ -152,10 +152,10 @@ Partial Public Class EMR_TreatmentBoard
                     ' A header is written only on the first row of a group. That row must carry a
                     ' medicine or some advice.
                     If prevvisitdate = Nothing And (IsDBNull(dr("MedicineName")) = False Or advice_Data <> "") Then
-                        counevents += 1
+                        intGroupCount += 1
                         ' With RowCount 2, reaching the third group header leaves the loop. The
                         ' table is still closed after the loop.
-                        If counevents > bolgpCount And bolgpCount <> 0 Then
+                        If intGroupCount > intRowCount And intRowCount <> 0 Then
                             Exit For
                         End If
                         sbcorse.AppendLine("<tr class='subColortd' style='text-align: left;'>")

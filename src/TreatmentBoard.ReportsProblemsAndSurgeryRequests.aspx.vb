@@ -26,11 +26,11 @@ Partial Class EMR_TreatmentBoard
             Dim strDoctorCode As String = ""
 
             Dim strPtNo As String = paramData("PtNo")
-            Dim strVisitOPIP As String = paramData("VisitNo")
+            Dim strVisitNo As String = paramData("VisitNo")
             Dim strDoCode As String = paramData("DoCode")
-            Dim strVitalType As String = paramData("MultiVitals")
+            Dim strMultiVitals As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
-            Dim CmpExp As String = paramData("ExpandMode")
+            Dim strExpandMode As String = paramData("ExpandMode")
             Dim PresDispMode As Integer = 0
             Dim strFirstVitalDateTime As String = ""
 
@@ -104,11 +104,11 @@ Partial Class EMR_TreatmentBoard
             Dim strDoctorCode As String = ""
 
             Dim strPtNo As String = paramData("PtNo")
-            Dim strVisitOPIP As String = paramData("VisitNo")
+            Dim strVisitNo As String = paramData("VisitNo")
             Dim strDoCode As String = paramData("DoCode")
-            Dim strVitalType As String = paramData("MultiVitals")
+            Dim strMultiVitals As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
-            Dim CmpExp As String = paramData("ExpandMode")
+            Dim strExpandMode As String = paramData("ExpandMode")
             Dim PresDispMode As Integer = 0
             Dim strFirstVitalDateTime As String = ""
 
@@ -169,11 +169,11 @@ Partial Class EMR_TreatmentBoard
 
 
             Dim strPtNo As String = paramData("PtNo")
-            Dim strVisitOPIP As String = paramData("VisitNo")
+            Dim strVisitNo As String = paramData("VisitNo")
             Dim strDoCode As String = paramData("DoCode")
-            Dim strVitalType As String = paramData("MultiVitals")
+            Dim strMultiVitals As String = paramData("MultiVitals")
             Dim strMyData As String = paramData("Mydata")
-            Dim CmpExp As String = paramData("ExpandMode")
+            Dim strExpandMode As String = paramData("ExpandMode")
             Dim PresDispMode As Integer = 0
             Dim strFirstVitalDateTime As String = ""
 

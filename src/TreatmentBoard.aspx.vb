@@ -38,7 +38,7 @@ Partial Class EMR_TreatmentBoard
             Dim strExpandMode As String = paramData("ExpandMode")
             Dim Rowcount As Integer = 0
             Dim OPIP As String = ""
-            Dim strRowcount As Integer = paramData("RowCount")
+            Dim intRowCount As Integer = paramData("RowCount")
             Dim strvisithistory As Boolean = False
             If strMydata = "Y" Then  '/Chks current login doctor filter
                 strDoctorCode = strDocode
@@ -65,7 +65,7 @@ Partial Class EMR_TreatmentBoard
 
             End If
 
-            dtVisits = treatmentsBLL.GetVisits(strPtNo, strDepartCode, strvisithistory, strRowcount)
+            dtVisits = treatmentsBLL.GetVisits(strPtNo, strDepartCode, strvisithistory, intRowCount)
             If dtVisits.Rows.Count > 0 Then
 
                 If strExpandMode = "Y" Then
@@ -123,7 +123,7 @@ Partial Class EMR_TreatmentBoard
             Dim strExpandMode As String = paramData("ExpandMode")
             Dim Rowcount As Integer = 0
             Dim OPIP As String = ""
-            Dim strRowcount As Integer = paramData("RowCount")
+            Dim intRowCount As Integer = paramData("RowCount")
             Dim strvisithistory As Boolean = False
             Dim opHistoryDis As String = ""
             Dim strDepartCode As String = ""
