@@ -228,14 +228,14 @@ Partial Class EMR_TreatmentBoard
                 sbPatientOrders.AppendLine("<td  class='TableHead' style='white-space: pre-wrap;width:48%;'>Remarks</td>")
                 sbPatientOrders.AppendLine("</tr>")
                 Dim counter As Integer = 0
-                Dim intChitID As Int32 = 0
-                Dim strvisittime As String = ""
+                Dim intVisitCount As Int32 = 0
+                Dim strVisitSlNo As String = ""
                 For Each objdr As DataRow In objdt.Rows
-                    If strvisittime <> objdr("VSC_SLNO") Then
-                        If intChitID = intRowCount And intRowCount <> 0 Then
+                    If strVisitSlNo <> objdr("VSC_SLNO") Then
+                        If intVisitCount = intRowCount And intRowCount <> 0 Then
                             Exit For
                         End If
-                        intChitID = intChitID + 1
+                        intVisitCount = intVisitCount + 1
 
                         sbPatientOrders.AppendLine("<tr><th colspan='5' class='subColortd' style='color: black;text-align:left;'>Visit Date :-" & objGenFun.GetDateString(objdr("Visittime"), "dd/MM/yyyy hh:mm:ss tt") & "")
                         sbPatientOrders.AppendLine("&nbsp &nbsp  Consulted Time :- " & objGenFun.GetDateString(objdr("CONSULTTIME"), "hh:mm:ss tt") & "&nbsp &nbsp  Doctor :- " & Web.HttpUtility.HtmlEncode(objdr("DocSalutAlias").ToString()) & "." & Web.HttpUtility.HtmlEncode(objdr("DOC_NAME").ToString()) & "</th></tr>")
@@ -257,7 +257,7 @@ Partial Class EMR_TreatmentBoard
 
                     sbPatientOrders.AppendLine("</tr>")
 
-                    strvisittime = objdr("VSC_SLNO")
+                    strVisitSlNo = objdr("VSC_SLNO")
 
                 Next
                 sbPatientOrders.AppendLine("</table>")

@@ -53,12 +53,12 @@ Partial Class EMR_TreatmentBoard
                 sbPhysioNotes.AppendLine("<td class='TableHead' style='width:20%;text-align:left;'>Advice</td>")
                 sbPhysioNotes.AppendLine("</tr>")
                 Dim PhysioNotesDate As String = ""
-                Dim PhysioNotesdateFlag As String = ""
-                Dim Session As Integer = 0
+                Dim PhysioNoteRowDate As String = ""
+                Dim SessionCode As Integer = 0
                 Dim SessionCount As Integer = 0
                 For j As Integer = 0 To dtPhysioNotes.Rows.Count - 1
-                    PhysioNotesdateFlag = objGenFun.GetDateString(dtPhysioNotes.Rows(j)("PHY_RESULTDATE"), "dd/MM/yyyy")
-                    If PhysioNotesDate <> PhysioNotesdateFlag Then
+                    PhysioNoteRowDate = objGenFun.GetDateString(dtPhysioNotes.Rows(j)("PHY_RESULTDATE"), "dd/MM/yyyy")
+                    If PhysioNotesDate <> PhysioNoteRowDate Then
                         sbPhysioNotes.AppendLine("<tr class='clsPhysioNoteRow' style='background-color:#efe8e8;'>")
                         SessionCount += 1
                         PhysioNotesCount = PhysioNotesCount + 1
@@ -76,7 +76,7 @@ Partial Class EMR_TreatmentBoard
                         sbPhysioNotes.AppendLine("</tr>")
                     End If
                     PhysioNotesDate = objGenFun.GetDateString(dtPhysioNotes.Rows(j)("PHY_RESULTDATE"), "dd/MM/yyyy")
-                    Session = dtPhysioNotes.Rows(j)("sessioncode")
+                    SessionCode = dtPhysioNotes.Rows(j)("sessioncode")
                 Next
                 sbPhysioNotes.AppendLine("</table></div></div></div>")
             End If
@@ -153,12 +153,12 @@ Partial Class EMR_TreatmentBoard
                 sbOrderStatusHistory.AppendLine("<td class='TableHead' style='width:30%;'>Remarks</td>")
                 sbOrderStatusHistory.AppendLine("<td class='TableHead' style='width:10%;'>Status</td>")
                 sbOrderStatusHistory.AppendLine("</tr>")
-                Dim OrderStatusDate As String
+                Dim OrderStatusVisitSlNo As String
                 OrderStatusCount = 0
-                OrderStatusDate = ""
+                OrderStatusVisitSlNo = ""
                 For Each ItemOrder In dtOrderHistory.Rows
                     OrderStatusCount = OrderStatusCount + 1
-                    If OrderStatusDate <> ItemOrder("VSC_SLNO") Then
+                    If OrderStatusVisitSlNo <> ItemOrder("VSC_SLNO") Then
                         sbOrderStatusHistory.AppendLine("<tr><th colspan='7' class='subColortd' style='color: black;text-align:left;'>Visit Date :-" & objGenFun.GetDateString(ItemOrder.Item("Visittime"), "dd/MM/yyyy hh:mm:ss tt") & "")
                         sbOrderStatusHistory.AppendLine("&nbsp &nbsp  Consulted Time :- " & objGenFun.GetDateString(ItemOrder.Item("CONSULTTIME"), "hh:mm:ss tt") & "&nbsp &nbsp  Doctor :- " & HttpUtility.HtmlEncode(ItemOrder("DocSalutAlias").ToString()) & "." & HttpUtility.HtmlEncode(ItemOrder("DOC_NAME").ToString()) & "</th></tr>")
                         OrderStatusCount = 1
@@ -194,7 +194,7 @@ Partial Class EMR_TreatmentBoard
                         End If
                     End If
                     sbOrderStatusHistory.AppendLine("</tr>")
-                    OrderStatusDate = ItemOrder("VSC_SLNO")
+                    OrderStatusVisitSlNo = ItemOrder("VSC_SLNO")
                 Next
                 sbOrderStatusHistory.AppendLine("</table>")
                 sbOrderStatusHistory.AppendLine("</div>")
