@@ -47,9 +47,9 @@ Partial Class EMR_TreatmentBoard
                 Doctor_Name As String = ""
             If Mydata = "Y" Then strDoctorCode = DoCode
 
-            Dim brModuleModule As SettingsBLL = New SettingsBLL
-            Dim _HospitalSettings = brModuleModule.GetHospitalSettings()
-            Dim opCodeBll As OpConsultBLL = New OpConsultBLL
+            Dim objSettingsBLL As SettingsBLL = New SettingsBLL
+            Dim _HospitalSettings = objSettingsBLL.GetHospitalSettings()
+            Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL
 
             Dim dt As DataTable = New DataTable
             Dim dt1 As DataTable = New DataTable
@@ -57,7 +57,7 @@ Partial Class EMR_TreatmentBoard
 
 
             Dim Dateread As String = ""
-            Dim ncompcode As Double
+            Dim prevOpnKey As Double
             'Physical examination
             dt = objBll.LoadCompExam(0, CStr(6), PtNo, "", "", "Y", introwcount)
 
@@ -76,10 +76,10 @@ Partial Class EMR_TreatmentBoard
                         Dateread = ""
                         ' A date is printed only when Opn_key differs from the previous row's, so
                         ' rows of one entry sit under a single date. This only groups correctly if
-                        ' rows with the same key come back adjacent. ncompcode starts at 0, so the
+                        ' rows with the same key come back adjacent. prevOpnKey starts at 0, so the
                         ' first row gets a date unless its Opn_key reads as 0. Val also gives 0
                         ' for non-numeric text.
-                        If Not ncompcode = Val(dr("Opn_key")) Then
+                        If Not prevOpnKey = Val(dr("Opn_key")) Then
                             ' The date comes out as two-digit day, two-digit month and four-digit
                             ' year, separated by slashes.
                             Dateread = GenFun.GetDateString(CDate(dr("VSD_DATE")), "dd/MM/yyyy")
@@ -104,7 +104,7 @@ Partial Class EMR_TreatmentBoard
                         If dr("REMARKS").ToString().Trim.Length > 0 Then sbTreatmentBoardDetails.Append(" : ")
                         sbTreatmentBoardDetails.AppendLine(HttpUtility.HtmlEncode(dr("REMARKS").ToString()) & "</div>")
                         sbTreatmentBoardDetails.AppendLine("</td></tr>")
-                        ncompcode = Val(dr("Opn_key"))
+                        prevOpnKey = Val(dr("Opn_key"))
                     Next
 
                     ' Only the first row's user and doctor are shown, even when the rows come from
@@ -188,8 +188,8 @@ Partial Class EMR_TreatmentBoard
             If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
-            Dim brModuleModule As SettingsBLL = New SettingsBLL
-            Dim opCodeBll As OpConsultBLL = New OpConsultBLL
+            Dim objSettingsBLL As SettingsBLL = New SettingsBLL
+            Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL
 
             Dim dt As DataTable = New DataTable
             Dim dt1 As DataTable = New DataTable
@@ -197,7 +197,7 @@ Partial Class EMR_TreatmentBoard
 
 
             Dim Dateread As String = ""
-            Dim ncompcode As Double
+            Dim prevOpnKey As Double
             'Past Medical History
             dt = objBll.LoadCompExam(0, CStr(3), PtNo, "", "", "Y", introwcount)
             If dt.Rows.Count > 0 Then
@@ -209,7 +209,7 @@ Partial Class EMR_TreatmentBoard
                             ' This follows the same date grouping as the physical examination
                             ' panel: a date appears only when Opn_key changes from the previous
                             ' row.
-                            If Not ncompcode = Val(dr("Opn_key")) Then
+                            If Not prevOpnKey = Val(dr("Opn_key")) Then
                                 Dateread = GenFun.GetDateString(CDate(dr("VSD_DATE")), "dd/MM/yyyy")
                             End If
 
@@ -224,12 +224,12 @@ Partial Class EMR_TreatmentBoard
                             ' Period 3 prints "(3 " followed by the name GetPeriodType gives for
                             ' PERIODTYPE and ")". IIf evaluates both branches, so PERIODTYPE must
                             ' convert to PeriodTypes even when no period is shown.
-                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & opCodeBll.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
+                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & objOpConsultBLL.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
                             ' Unlike the description, the remarks here are only encoded and keep
                             ' their raw line breaks.
                             sbTreatmentBoardDetails.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dr("REMARKS").ToString()) & "</div>")
                             sbTreatmentBoardDetails.AppendLine("</td></tr>")
-                            ncompcode = Val(dr("Opn_key"))
+                            prevOpnKey = Val(dr("Opn_key"))
                         Next
                     End If
                 End If
@@ -286,8 +286,8 @@ Partial Class EMR_TreatmentBoard
             If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
-            Dim brModuleModule As SettingsBLL = New SettingsBLL
-            Dim opCodeBll As OpConsultBLL = New OpConsultBLL
+            Dim objSettingsBLL As SettingsBLL = New SettingsBLL
+            Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL
 
             Dim dt As DataTable = New DataTable
             Dim dt1 As DataTable = New DataTable
@@ -295,7 +295,7 @@ Partial Class EMR_TreatmentBoard
 
 
             Dim Dateread As String = ""
-            Dim ncompcode As Double
+            Dim prevOpnKey As Double
 
             dt = objBll.LoadCompExam(0, CStr(7), PtNo, "", "", "Y", introwcount)
             If dt.Rows.Count > 0 Then
@@ -306,7 +306,7 @@ Partial Class EMR_TreatmentBoard
 
                         For Each dr As DataRow In dt1.Rows
                             Dateread = ""
-                            If Not ncompcode = Val(dr("Opn_key")) Then
+                            If Not prevOpnKey = Val(dr("Opn_key")) Then
                                 Dateread = GenFun.GetDateString(CDate(dr("VSD_DATE")), "dd/MM/yyyy")
                             End If
 
@@ -320,12 +320,12 @@ Partial Class EMR_TreatmentBoard
                             ' Yes is shown only when USEYES equals "1"; any other value shows No.
                             ' As above, IIf evaluates both branches, so PERIODTYPE must convert
                             ' even when Period is 0.
-                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " : " & IIf(dr("USEYES") = "1", "Yes", "No") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & opCodeBll.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
+                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " : " & IIf(dr("USEYES") = "1", "Yes", "No") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & objOpConsultBLL.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
                             ' Remarks are encoded first and line breaks turned into <br />
                             ' afterwards, so the tags are not escaped.
                             sbTreatmentBoardDetails.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dr("REMARKS").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</div>")
                             sbTreatmentBoardDetails.AppendLine("</td></tr>")
-                            ncompcode = Val(dr("Opn_key"))
+                            prevOpnKey = Val(dr("Opn_key"))
                         Next
 
                     End If
@@ -391,8 +391,8 @@ Partial Class EMR_TreatmentBoard
             If Mydata = "Y" Then strDoctorCode = DoCode
 
             Dim _HospitalSettings = New HospitalSettingsDto()
-            Dim brModuleModule As SettingsBLL = New SettingsBLL
-            Dim opCodeBll As OpConsultBLL = New OpConsultBLL
+            Dim objSettingsBLL As SettingsBLL = New SettingsBLL
+            Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL
 
             Dim dt As DataTable = New DataTable
             Dim dt1 As DataTable = New DataTable
@@ -400,7 +400,7 @@ Partial Class EMR_TreatmentBoard
 
 
             Dim Dateread As String = ""
-            Dim ncompcode As Double
+            Dim prevOpnKey As Double
 
             dt = objBll.LoadCompExam(0, CStr(4), PtNo, "", "", "Y", introwcount)
 
@@ -414,7 +414,7 @@ Partial Class EMR_TreatmentBoard
                             Dateread = ""
                             ' A date is printed only on the first row of each Opn_key run. This
                             ' relies on the rows for one entry arriving together.
-                            If Not ncompcode = Val(dr("Opn_key")) Then
+                            If Not prevOpnKey = Val(dr("Opn_key")) Then
                                 Dateread = GenFun.GetDateString(CDate(dr("VSD_DATE")), "dd/MM/yyyy")
                             End If
 
@@ -427,10 +427,10 @@ Partial Class EMR_TreatmentBoard
                             sbTreatmentBoardDetails.AppendLine("<td style='width:85%;'>")
                             ' A period of 0, blank or non-numeric gives Val 0, so the parentheses
                             ' are left out.
-                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & opCodeBll.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
+                            sbTreatmentBoardDetails.AppendLine("<span class='SubTextSummary'>" & HttpUtility.HtmlEncode(dr("DESCRIPTION").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " " & IIf(Val(dr("Period")) > 0, "(" & HttpUtility.HtmlEncode(dr("Period").ToString()) & " " & objOpConsultBLL.GetPeriodType(CType(dr("PERIODTYPE"), EMRItemDto.PeriodTypes)) & ")", "") & "</span>")
                             sbTreatmentBoardDetails.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dr("REMARKS").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</div>")
                             sbTreatmentBoardDetails.AppendLine("</td></tr>")
-                            ncompcode = Val(dr("Opn_key"))
+                            prevOpnKey = Val(dr("Opn_key"))
                         Next
 
                     End If

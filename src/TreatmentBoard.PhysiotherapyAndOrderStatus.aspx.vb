@@ -35,10 +35,10 @@ Partial Class EMR_TreatmentBoard
                 strDoctorCode = DocCode
             End If
             Dim sbPhysioNotesList As New System.Text.StringBuilder
-            Dim objphysioTherapylst As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
+            Dim objPhysiotherapyBLL As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
             dtPhysioNotes.Clear()
             dtPhysioNotes.Reset()
-            dtPhysioNotes = objphysioTherapylst.PhysiotherapyResultView(PtNo, "", "", "", "Y")
+            dtPhysioNotes = objPhysiotherapyBLL.PhysiotherapyResultView(PtNo, "", "", "", "Y")
             If Not dtPhysioNotes Is Nothing AndAlso dtPhysioNotes.Rows.Count > 0 Then
                 PhysioNotesCount = 0
                 sbPhysioNotes.AppendLine("<div id='divPhysioNotesData'><div id='divPhysioNotes' class='TSDashBoard SixtyPerW LGBorder W98' >")
@@ -130,13 +130,12 @@ Partial Class EMR_TreatmentBoard
             If mydata = "Y" Then
                 strDoctorCode = DocCode
             End If
-            Dim objorderlst As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dtOrderHistory As New DataTable
             OrderStatusCount = 0
             Dim objSettingDto As New DoctorSettingsDto
             Dim objSetting As New SettingsBLL
             objSettingDto = objSetting.GetDoctorSettings(DocCode)
-            dtOrderHistory = objorderlst.GetInvestigationRequestsHistory(strDoctorCode, PtNo, "", "")
+            dtOrderHistory = objTreatmentBoardBLL.GetInvestigationRequestsHistory(strDoctorCode, PtNo, "", "")
             If dtOrderHistory.Rows.Count > 0 Then
                 sbOrderStatusHistory.AppendLine("<div id='divsumOrdersStatus'><div id='divOrderStatus' class='TSDashBoard ThirtyPerW LGBorder W98  draggable' >")
                 sbOrderStatusHistory.AppendLine("<h4>INVESTIGATION ORDER STATUS <img src='../img/minimize16.png' class='DocMaximize FLR' data-value=""0""  title='Minimize View' /></h4>")

@@ -26,7 +26,7 @@ Partial Public Class EMR_TreatmentBoard
         Dim countrow As Integer
         Try
             Dim intRowCount As Integer
-            Dim TreatmentBoard As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
+            Dim objTreatmentBoardBLL As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dadvice As New DataSet
             Dim newadvice_noMC As New DataTable
             Dim newadvice As DataTable
@@ -65,7 +65,7 @@ Partial Public Class EMR_TreatmentBoard
             newadvice = New DataTable
             Dim advicecount As Long = 0
 
-            newadvice = TreatmentBoard.GetPrescriptionDetails(strPtNo, strDoctorCode, "")
+            newadvice = objTreatmentBoardBLL.GetPrescriptionDetails(strPtNo, strDoctorCode, "")
 
             Slno_Row = ""
             docname = ""

@@ -16,7 +16,7 @@ Partial Class EMR_TreatmentBoard
     <WebMethod()> _
     Public Shared Function ReportsAndnotes(paramData As Dictionary(Of String, String)) As String
         Try
-            Dim basBLL As New EMRItemBLL()
+            Dim objEMRItemBLL As New EMRItemBLL()
             Dim dsdetails As New DataSet()
             Dim dt As New DataTable()
             Dim sb As New StringBuilder()
@@ -46,12 +46,12 @@ Partial Class EMR_TreatmentBoard
 
             Dim objHosSettingDTO As New HospitalSettingsDto()
             Dim objHosSettingBLL As New SettingsBLL()
-            Dim ObjOpApp As New OpConsultBLL()
+            Dim objOpConsultBLL As New OpConsultBLL()
             Dim dtDetails As New DataTable()
             Dim dtComp As New DataTable()
-            Dim sbAllerges As New StringBuilder()
+            Dim sbClinicalProblem As New StringBuilder()
 
-            dtDetails = basBLL.LoadCompExam(0, 8, strPtNo, "", "", "Y", rowCount)
+            dtDetails = objEMRItemBLL.LoadCompExam(0, 8, strPtNo, "", "", "Y", rowCount)
             If dtDetails.Rows.Count > 0 Then
 
                 If (dtDetails.Select("COMPEXAMTYPE = 8").Length > 0) Then
@@ -94,7 +94,7 @@ Partial Class EMR_TreatmentBoard
     <WebMethod()> _
     Public Shared Function ClinicalProblems(paramData As Dictionary(Of String, String)) As String
         Try
-            Dim basBLL As New EMRItemBLL()
+            Dim objEMRItemBLL As New EMRItemBLL()
             Dim dsdetails As New DataSet()
             Dim dt As New DataTable()
             Dim sb As New StringBuilder()
@@ -124,29 +124,29 @@ Partial Class EMR_TreatmentBoard
 
             Dim objHosSettingDTO As New HospitalSettingsDto()
             Dim objHosSettingBLL As New SettingsBLL()
-            Dim ObjOpApp As New OpConsultBLL()
+            Dim objOpConsultBLL As New OpConsultBLL()
             Dim dtDetails As New DataTable()
             Dim dtComp As New DataTable()
-            Dim sbAllerges As New StringBuilder()
+            Dim sbClinicalProblem As New StringBuilder()
 
             Dim dtCP As New DataTable()
-            dtCP = ObjOpApp.GetClinicalProblemDetails(strPtNo)
+            dtCP = objOpConsultBLL.GetClinicalProblemDetails(strPtNo)
             If dtCP.Rows.Count > 0 Then
                 If Not IsDBNull(dtCP.Rows(0).Item("CPC_CLPROBLEM")) Then
-                    sbAllerges.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dtCP.Rows(0).Item("CPC_CLPROBLEM").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</div>")
+                    sbClinicalProblem.AppendLine("<div class='divArticle'>" & HttpUtility.HtmlEncode(dtCP.Rows(0).Item("CPC_CLPROBLEM").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</div>")
                 End If
             End If
             dtComp.Clear()
-            If sbAllerges.Length > 0 Then
+            If sbClinicalProblem.Length > 0 Then
                 sb.AppendLine("<div id='divClinicalProblem' class='TSDashBoard ThirtyPerW LGBorder '>")
                 sb.AppendLine("<h4>CLINICAL PROBLEM<img src='../img/maximize16.png' class='DocMaximize FLR' data-value=""0""  title='Maximize View' /></h4>")
                 sb.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
 
-                sb.AppendLine(sbAllerges.ToString())
+                sb.AppendLine(sbClinicalProblem.ToString())
 
                 sb.AppendLine("</div>")
                 sb.AppendLine("</div>")
-                sbAllerges.Clear()
+                sbClinicalProblem.Clear()
             End If
 
             Return sb.ToString()
@@ -277,18 +277,18 @@ Partial Class EMR_TreatmentBoard
                     sb.AppendLine("<td class='TableData'>" & If(IsDBNull(dr1("SurgeryDate")), "", SFunc.GetDateString(CDate(dr1("SurgeryDate")), "dd/MM/yyyy hh:mm:ss tt")) & "</td>")
                     sb.AppendLine("<td class='TableData'> Dr. " & HttpUtility.HtmlEncode(StrConv(dr1("DoctorName").ToString(), VbStrConv.ProperCase)) & "</td>")
 
-                    Dim SurName1 As String = ""
+                    Dim strSurgeryName As String = ""
                     If Val(dr1("cnt").ToString()) > 1 Then
-                        SurName1 = SurgeryBLL.GetMultipleSurNameRequest((dr1("ReqNo")))
+                        strSurgeryName = SurgeryBLL.GetMultipleSurNameRequest((dr1("ReqNo")))
                     Else
                         If Not IsDBNull(dr1("Surgeryname")) Then
-                            SurName1 = HttpUtility.HtmlEncode(StrConv(dr1("Surgeryname"), VbStrConv.ProperCase))
+                            strSurgeryName = HttpUtility.HtmlEncode(StrConv(dr1("Surgeryname"), VbStrConv.ProperCase))
                         End If
                         If Not IsDBNull(dr1("SurgeryFreeText")) Then
-                            SurName1 = HttpUtility.HtmlEncode(StrConv(dr1("SurgeryFreeText"), VbStrConv.ProperCase))
+                            strSurgeryName = HttpUtility.HtmlEncode(StrConv(dr1("SurgeryFreeText"), VbStrConv.ProperCase))
                         End If
                     End If
-                    sb.AppendLine("<td class='TableData'>" & IIf(dr1("cnt") > 1 Or dr1("bookcnt") > 1, "<div title='Multiple Surgery' class='Legend' style='display:block; color:red; margin-top: -2px;padding:1px;'>M</div>", "") & SurName1 & "</td>")
+                    sb.AppendLine("<td class='TableData'>" & IIf(dr1("cnt") > 1 Or dr1("bookcnt") > 1, "<div title='Multiple Surgery' class='Legend' style='display:block; color:red; margin-top: -2px;padding:1px;'>M</div>", "") & strSurgeryName & "</td>")
                     sb.AppendLine("<td class='TableData'>" & dr1("RequestStatus") & "</td>")
                     If AssessmentEnabled = "Y" Then
                         sb.AppendLine("<td class='TableData'>" & dr1("Assessmentstatus").ToString() & "</td>")

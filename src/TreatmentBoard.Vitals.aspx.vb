@@ -21,7 +21,7 @@ Partial Class EMR_TreatmentBoard
         Try
             Dim ptNo As String, visitNo As String, doCode As String, MultiVitals As String, Mydata As String, expandMode As String
 
-            Dim ti As Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL = New TreatmentBoardBLL()
+            Dim objTreatmentBoardBLL As New TreatmentBoardBLL()
             Dim dtSet As New Data.DataSet
             Dim dt As New Data.DataTable
             Dim strBuilder As New System.Text.StringBuilder
@@ -50,7 +50,7 @@ Partial Class EMR_TreatmentBoard
             dt.Reset()
             cnt = 0
             hsDto = objSetBll.GetHospitalSettings()
-            dt = ti.RetrieveVitals(ptNo, strDoctorCode, "", "", "")
+            dt = objTreatmentBoardBLL.RetrieveVitals(ptNo, strDoctorCode, "", "", "")
 
             If dt.Rows.Count > 0 Then
                 Dim drw As DataRow = dt.[Select]("", "ENT_DATE desc").FirstOrDefault

@@ -131,7 +131,7 @@ Partial Class EMR_TreatmentBoard
             Dim settingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
             Dim ChkOPIP As Boolean = False
             Dim strHistoryText As String = ""
-            Dim primaryiag As Boolean = False
+            Dim primarydiag As Boolean = False
             Dim secondarydiag As Boolean = False
 
 
@@ -176,7 +176,7 @@ Partial Class EMR_TreatmentBoard
                         sbDiag.AppendLine("<tr style=''><td class='subColortd' style='text-align: center; width:30%;vertical-align:top;'><div ><b>" + genFun.GetDateString(visitdr("VSD_DATE"), "dd/MM/yyyy <br/> hh:mm:ss tt ") + "</b></div></td>")
 
                         sbDiag.AppendLine("<td>")
-                        primaryiag = False
+                        primarydiag = False
                         secondarydiag = False
                     End If
 
@@ -195,9 +195,9 @@ Partial Class EMR_TreatmentBoard
                                     sbDiag.AppendLine("<div style='width:30px;' ></div>")
                                 End If
                             Else
-                                If primaryiag = False Then
+                                If primarydiag = False Then
                                     sbDiag.AppendLine("<div title='Primary Diagnosis'  class=' diag'>PD</div>")
-                                    primaryiag = True
+                                    primarydiag = True
                                 Else
                                     sbDiag.AppendLine("<div style='width:30px;' ></div>")
                                 End If
@@ -214,9 +214,9 @@ Partial Class EMR_TreatmentBoard
                                     sbDiag.AppendLine("<div style='width:30px;' ></div>")
                                 End If
                             Else
-                                If primaryiag = False Then
+                                If primarydiag = False Then
                                     sbDiag.AppendLine("<div title='Primary Diagnosis'  class=' diag'>PD</div>")
-                                    primaryiag = True
+                                    primarydiag = True
                                 Else
                                     sbDiag.AppendLine("<div style='width:30px;' ></div>")
                                 End If
