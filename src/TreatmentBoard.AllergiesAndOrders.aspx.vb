@@ -42,7 +42,7 @@ Partial Class EMR_TreatmentBoard
             dtallergy_NKA = New DataTable()
             dtallergy_NKA = objAllergiesBLL.RetrieveAsDt(strPtNo, 50, "")
 
-            If objdt.Rows.Count > 0 Or objDt_Allergy_Other.Rows.Count Or dtallergy_NKA.Rows.Count > 0 Then
+            If objdt.Rows.Count > 0 Or objDt_Allergy_Other.Rows.Count > 0 Or dtallergy_NKA.Rows.Count > 0 Then
                 If strExpandMode = "Y" Then
                     sbPatientAllergies.AppendLine("<div id='divAllerg' class='TSDashBoard ThirtyPerW LGBorder  draggable HAW98'>")
                     sbPatientAllergies.AppendLine("<h4 class='clsDragico'>Allergies<img src='../img/minimize16.png' border='0' class='DocMaximize FLR clsClkIco' title='Minimize View' />")

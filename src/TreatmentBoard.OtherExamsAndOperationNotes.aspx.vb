@@ -230,8 +230,7 @@ Partial Class EMR_TreatmentBoard
                         End If
 
                         If Not IsDBNull(dRow("OTENDTIME")) Then
-                            Dim intDiff As Integer = 0
-                            intDiff = DateDiff("D", dRow("OTENDTIME"), DateTime.Now)
+                            Dim intDiff As Integer = DateDiff("D", dRow("OTENDTIME"), DateTime.Now)
                             If intDiff > 0 Then
                                 sb.AppendLine("<label class='clssurgCompld' style='margin-left:20px;color: #a72d2d;font-style: italic;'>Surgery Completed days :</label>")
                                 sb.AppendLine("<label class='clssurgCompldDays' style='color: #a72d2d;font-style: italic;'>" & intDiff & " Days</label>")

@@ -102,8 +102,7 @@ Partial Class EMR_TreatmentBoard
 
     Public Shared Function GetImageFromUrl(ByVal Url As String) As Byte()
         Using client As New WebClient
-            Dim bytes As Byte() = client.DownloadData(Url)
-            Return bytes
+            Return client.DownloadData(Url)
         End Using
     End Function
 #End Region

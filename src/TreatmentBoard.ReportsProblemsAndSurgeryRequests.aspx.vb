@@ -279,7 +279,7 @@ Partial Class EMR_TreatmentBoard
 
                     Dim strSurgeryName As String = ""
                     If Val(dr1("cnt").ToString()) > 1 Then
-                        strSurgeryName = SurgeryBLL.GetMultipleSurNameRequest((dr1("ReqNo")))
+                        strSurgeryName = SurgeryBLL.GetMultipleSurNameRequest(dr1("ReqNo"))
                     Else
                         If Not IsDBNull(dr1("Surgeryname")) Then
                             strSurgeryName = HttpUtility.HtmlEncode(StrConv(dr1("Surgeryname"), VbStrConv.ProperCase))
@@ -295,12 +295,7 @@ Partial Class EMR_TreatmentBoard
                     End If
 
                     If Not IsDBNull(dr1("Remarks")) Then
-                        Dim s As String = HttpUtility.HtmlEncode(dr1("Remarks").ToString())
-                        Dim strs As String = ""
-                        strs = Replace(s, vbCrLf, "<br />")
-                        strs = Replace(strs, vbCr, "<br />")
-                        strs = Replace(strs, vbLf, "<br />")
-                        sb.AppendLine("<td class='TableData'>" & strs & "</td>")
+                        sb.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(dr1("Remarks").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</td>")
                     Else
                         sb.AppendLine("<td class='TableData'></td>")
                     End If

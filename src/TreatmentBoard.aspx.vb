@@ -180,7 +180,6 @@ Partial Class EMR_TreatmentBoard
                         secondarydiag = False
                     End If
 
-                    Dim icd_code_lof As String = ""
                     If Not IsDBNull(visitdr("ICD_CODE")) Then
                         sbDiag.AppendLine("<article> ")
 
@@ -203,7 +202,7 @@ Partial Class EMR_TreatmentBoard
                                 End If
                             End If
 
-                            sbDiag.AppendLine("</td><td><b>? " & HttpUtility.HtmlEncode(visitdr("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(visitdr("ICC_DESC").ToString()) & icd_code_lof & "</td></tr></table></article>")
+                            sbDiag.AppendLine("</td><td><b>? " & HttpUtility.HtmlEncode(visitdr("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(visitdr("ICC_DESC").ToString()) & "</td></tr></table></article>")
                         Else
                             sbDiag.AppendLine("<table><tr><td>")
                             If visitdr("ICD_LEVEL") = 2 Then
@@ -222,7 +221,7 @@ Partial Class EMR_TreatmentBoard
                                 End If
                             End If
 
-                            sbDiag.AppendLine("</td><td><b>" & HttpUtility.HtmlEncode(visitdr("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(visitdr("ICC_DESC").ToString()) & icd_code_lof & "</td></tr></table></article>")
+                            sbDiag.AppendLine("</td><td><b>" & HttpUtility.HtmlEncode(visitdr("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(visitdr("ICC_DESC").ToString()) & "</td></tr></table></article>")
                         End If
 
                     End If
