@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>Jobs 9-18: complaints, history, review of systems, examinations, past and social history, reports, other examinations, clinical problem.</summary>
+''' <summary>Complaints, history, review of systems, examinations, past and social history, reports, other examinations, clinical problem.</summary>
 Public Class ClinicalNotesTests
 
     Private Const Entries As String = "INSERT INTO comp_exams (opn_key, compexamtype, edc_repkey, orderslno, description, remarks, period, periodtype, useyes) VALUES "

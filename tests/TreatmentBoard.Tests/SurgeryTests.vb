@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>Jobs 19-21: surgery requests, operation notes with their images, physiotherapy notes.</summary>
+''' <summary>Surgery requests, operation notes with their images, physiotherapy notes.</summary>
 Public Class SurgeryTests
 
     Private Shared Function Request(pt As String, doctor As String, time As String, status As String, ParamArray surgeries() As String) As Integer

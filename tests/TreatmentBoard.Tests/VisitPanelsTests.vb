@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>Jobs 2-8 and 22: visits, diagnoses, vitals, prescriptions, allergies, orders, visit period, order status.</summary>
+''' <summary>Visits, diagnoses, vitals, prescriptions, allergies, orders, visit period, order status.</summary>
 Public Class VisitPanelsTests
 
     <Fact>
