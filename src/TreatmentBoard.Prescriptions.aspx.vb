@@ -29,8 +29,8 @@ Partial Public Class EMR_TreatmentBoard
             Dim objTreatmentBoardBLL As New Cylaza.Mediware.CAS.Domain.TreatmentBoardBLL
             Dim dadvice As New DataSet
             Dim newadvice_noMC As New DataTable
-            Dim newadvice As DataTable
-            Dim selecteadvice As DataRow()
+            Dim dtPrescriptions As DataTable
+            Dim drPrescriptions As DataRow()
             Dim sbcorse As New System.Text.StringBuilder
             MyGen = New GenFunction
             Dim countnotes As Integer
@@ -62,10 +62,9 @@ Partial Public Class EMR_TreatmentBoard
             Catch ex As Exception
 
             End Try
-            newadvice = New DataTable
             Dim advicecount As Long = 0
 
-            newadvice = objTreatmentBoardBLL.GetPrescriptionDetails(strPtNo, strDoctorCode, "")
+            dtPrescriptions = objTreatmentBoardBLL.GetPrescriptionDetails(strPtNo, strDoctorCode, "")
 
             Slno_Row = ""
             docname = ""
@@ -79,11 +78,11 @@ Partial Public Class EMR_TreatmentBoard
             prevvisitdate = Nothing
 
             Dim inti As Integer = 1
-            selecteadvice = newadvice.Select()
+            drPrescriptions = dtPrescriptions.Select()
 
-            If selecteadvice.Length > 0 Then
+            If drPrescriptions.Length > 0 Then
 
-                If newadvice.Rows.Count > 0 Then
+                If dtPrescriptions.Rows.Count > 0 Then
                     ' ExpandMode "Y" renders the expanded panel with full width and a minimize
                     ' icon. Any other value gives the collapsed panel with a maximize icon.
                     If strExpandCollapse = "Y" Then
@@ -105,10 +104,10 @@ Partial Public Class EMR_TreatmentBoard
                     sbcorse.AppendLine("<td class='TableHead'>Total Qty</td>")
                     sbcorse.AppendLine("</tr>")
                     countrow = 0
-                    countnotes = selecteadvice.Length
+                    countnotes = drPrescriptions.Length
                 End If
 
-                For Each dr As DataRow In selecteadvice
+                For Each dr As DataRow In drPrescriptions
                     countrow = countrow + 1
                     ' A change in VSC_SLNO starts a new visit group. Advice still pending from the
                     ' previous group is written out first. Clearing prevvisitdate makes the next
