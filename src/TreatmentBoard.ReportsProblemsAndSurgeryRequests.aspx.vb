@@ -49,7 +49,6 @@ Partial Class EMR_TreatmentBoard
             Dim objOpConsultBLL As New OpConsultBLL()
             Dim dtDetails As New DataTable()
             Dim dtComp As New DataTable()
-            Dim sbClinicalProblem As New StringBuilder()
 
             dtDetails = objEMRItemBLL.LoadCompExam(0, 8, strPtNo, "", "", "Y", rowCount)
             If dtDetails.Rows.Count > 0 Then
