@@ -63,7 +63,7 @@ Partial Class EMR_TreatmentBoard
                         SessionCount += 1
                         PhysioNotesCount = PhysioNotesCount + 1
                         sbPhysioNotes.AppendLine("<td>" & SessionCount & "</td>")
-                        sbPhysioNotes.AppendLine("<td colspan='4'> " & objGenFun.GetDateString(dtPhysioNotes.Rows(j)("PHY_RESULTDATE"), "dd/MM/yyyy") & "</td>")
+                        sbPhysioNotes.AppendLine("<td colspan='4'> " & PhysioNoteRowDate & "</td>")
                         sbPhysioNotes.AppendLine("</tr>")
                     End If
                     If dtPhysioNotes(j)("PDC_DESC").ToString <> "" Or dtPhysioNotes(j)("SRESULT").ToString <> "" Or dtPhysioNotes(j)("ADVICE").ToString <> "" Then
@@ -75,7 +75,7 @@ Partial Class EMR_TreatmentBoard
                         sbPhysioNotes.AppendLine("<td style='white-space:pre-wrap;'>" & HttpUtility.HtmlEncode(dtPhysioNotes(j)("ADVICE").ToString) & "</td>")
                         sbPhysioNotes.AppendLine("</tr>")
                     End If
-                    PhysioNotesDate = objGenFun.GetDateString(dtPhysioNotes.Rows(j)("PHY_RESULTDATE"), "dd/MM/yyyy")
+                    PhysioNotesDate = PhysioNoteRowDate
                     SessionCode = dtPhysioNotes.Rows(j)("sessioncode")
                 Next
                 sbPhysioNotes.AppendLine("</table></div></div></div>")
